@@ -1,0 +1,12 @@
+Imports Microsoft.Office.Tools.Ribbon
+
+Public Class mainRibbon
+
+    Private Sub Ribbon1_Load(sender As Object, e As RibbonUIEventArgs) Handles MyBase.Load
+
+    End Sub
+
+    Private Sub Button1_Click(sender As Object, e As RibbonControlEventArgs) Handles buttonConfiguration.Click
+        ShowConfigurationForm()
+    End Sub
+End Class
