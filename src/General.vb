@@ -92,6 +92,10 @@ Module General
         Try
             ParentFolder = applicationObject.GetNamespace("MAPI").GetDefaultFolder(OlDefaultFolders.olFolderInbox)
             Folder = ParentFolder.Folders.Item("(*) ProcessMaker")
+            autopilotFolders.Clear()
+            For Each Folder In Folder.Folders.Item("Autopilot").Folders
+                If Folder.Name <> "Processed Emails" Then autopilotFolders.Add(Folder.Name, Folder.Name)
+            Next
         Catch ex As System.Exception
         End Try
     End Sub
@@ -126,8 +130,8 @@ Module General
                     xmlNodes = myXmlDocument.SelectNodes("//response//initialTasks")
                     If xmlNodes.Count > 0 Then
                         initialTasks = myXmlDocument.SelectNodes("//response//initialTasks//InitialTaskVO")
+                        autopilotTasks.Clear()
                         If initialTasks.Count > 0 Then
-                            autopilotTasks.Clear()
                             For i = 0 To initialTasks.Count - 1
                                 xmlNodes = myXmlDocument.SelectNodes("//response//initialTasks//InitialTaskVO[" & (i + 1).ToString & "]//TAS_UID")
                                 taskUID = xmlNodes(0).InnerText
@@ -295,6 +299,9 @@ Module General
             IncomingFolder.Folders.Item("F. Paused").SetCustomIcon(PictureDispConverter.ToIPictureDisp(My.Resources.casePaused))
         End If
 
+        CreateFolder(IncomingFolder, "Autopilot", "")
+        CreateFolder(IncomingFolder.Folders.Item("Autopilot"), "Processed Emails", "")
+
         OutlookFolders = Nothing
         IncomingFolder = Nothing
 
@@ -401,7 +408,8 @@ Module General
                 inExecution = False
             End If
         Catch ex As WebException
-            ShowConfigurationForm()
+            inExecution = False
+            configurationWindow.Invoke(New MethodInvoker(AddressOf ShowConfigurationForm))
         Catch e As System.Exception
         End Try
     End Sub

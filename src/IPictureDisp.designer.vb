@@ -1,7 +1,7 @@
 Imports System
 Imports System.Drawing
 Imports System.Windows.Forms
-Public Class IPictureDisp
+Public Class PictureDispConverter
     Inherits System.Windows.Forms.AxHost
     ''' <summary>
     ''' Crear una nueva instancia de la clase IPictureDisp
@@ -18,7 +18,7 @@ Public Class IPictureDisp
     ''' <returns>
     ''' IPictureDisp
     ''' </returns>
-    Public Shared Function FromImage(ByVal pImg As Image) As stdole.IPictureDisp
+    Public Shared Function ToIPictureDisp(ByVal pImg As Image) As stdole.IPictureDisp
         Dim aBmp As New Bitmap(16, 16)
         Dim g As Graphics = Graphics.FromImage(aBmp)
         g.FillRectangle(Brushes.White, 0, 0, 16, 16)

@@ -127,6 +127,8 @@ Public Class frmConfiguration
 
     Private Sub TimerControl_Tick(sender As Object, e As EventArgs) Handles TimerControl.Tick
         Try
+            General.AuthWithStamp(General.protocol & "://" & General.server & "/sys" & General.environment & "/" & General.language & "/" & General.skin & "/" & General.plugin & "/services/rest?method=authenticate", General.username, General.password)
+            General.AutoPilot()
             mThreadFic = New Thread(AddressOf General.GetCasesNumbers)
             mThreadFic.Start()
         Catch ex As Exception

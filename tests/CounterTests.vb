@@ -1,0 +1,63 @@
+Public Class CounterTests
+
+    Public Sub New()
+        AddIn.Start()
+        AddIn.SignIn("jane", "secret")
+        AddIn.TakeMessages()
+    End Sub
+
+    <Fact>
+    Public Sub EachTickPutsTheNewCasesOnTheFolders()
+        AddIn.TickUntil(Function() AddIn.Folder("B. Inbox").Name = "B. Inbox (1)" And AddIn.Folder("C. Draft").Name = "C. Draft (0)")
+        Assert.Empty(AddIn.TakeMessages())
+    End Sub
+
+    <Fact>
+    Public Sub AServerErrorIsShownAndStopsTheCounter()
+        AddIn.Run(Sub() userUID = "unknown")
+        Try
+            AddIn.TickUntil(Function() AddIn.Messages.Count > 0)
+            Assert.Equal({"An error ocurred: Unknown user."}, AddIn.TakeMessages())
+            AddIn.WaitFor(Function() Not configurationWindow.TimerControl.Enabled)
+        Finally
+            AddIn.SignIn("jane", "secret")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnUnreachableServerOpensTheConfigurationAndTheCounterResumesAfterIt()
+        AddIn.Run(Sub()
+                      configurationWindow.Hide()
+                      server = "localhost:1"
+                  End Sub)
+        AddIn.TickUntil(Function() configurationWindow.Visible)
+        AddIn.Run(Sub()
+                      server = "localhost:" & AddIn.Port
+                      AddIn.Folder("B. Inbox").Name = "B. Inbox"
+                      configurationWindow.ButtonCancel.PerformClick()
+                  End Sub)
+        AddIn.TickUntil(Function() AddIn.Folder("B. Inbox").Name = "B. Inbox (1)")
+    End Sub
+
+    <Fact>
+    Public Sub AfterThirtyMinutesTheUserIsSignedInAgainAndTheWebViewsRenewed()
+        Dim url As String = AddIn.Folder("C. Draft").WebViewURL
+        AddIn.Run(Sub() AddIn.Folder("C. Draft").WebViewURL = "")
+        AddIn.TickUntil(Function() AddIn.Folder("C. Draft").Name.StartsWith("C. Draft ("))
+        Assert.Equal("", AddIn.Folder("C. Draft").WebViewURL)
+        AddIn.Run(Sub() credStamp -= 1800001)
+        AddIn.TickUntil(Function() AddIn.Folder("C. Draft").WebViewURL = url)
+        Assert.True(credStamp > DateTime.UtcNow.Subtract(New DateTime(1970, 1, 1)).TotalMilliseconds - 60000)
+    End Sub
+
+    <Fact>
+    Public Sub TheFoldersWebViewsShowTheUsersLists()
+        Dim client As New Net.WebClient()
+        Dim todo As String = client.DownloadString(AddIn.Folder("B. Inbox").WebViewURL)
+        Assert.Contains("Purchase request #5", todo)
+        Assert.DoesNotContain("Purchase request #1", todo)
+        Dim start As String = client.DownloadString(AddIn.Folder("A. New Case").WebViewURL)
+        Assert.Contains("Purchase request", start)
+        Assert.DoesNotContain("Support ticket", start)
+    End Sub
+End Class
