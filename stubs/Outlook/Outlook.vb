@@ -125,7 +125,7 @@ Public Class MainWindow
         Dim i As Integer = 0
         For Each folder As Mail.MAPIFolder In folders
             If i = nodes.Count Then nodes.Add(New TreeNode() With {.Tag = folder})
-            Dim label As String = folder.Name & " (" & folder.Items.Count & ")" & If(folder.WebViewOn, "  " & folder.WebViewURL, "")
+            Dim label As String = folder.Name & "  [" & folder.Items.Count & " mails]" & If(folder.WebViewOn, "  " & folder.WebViewURL, "")
             If nodes(i).Text <> label Then nodes(i).Text = label
             Sync(nodes(i).Nodes, folder.Folders)
             i += 1
