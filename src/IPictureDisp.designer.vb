@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Public Class PictureDispConverter
     Inherits System.Windows.Forms.AxHost
     ''' <summary>
-    ''' Crear una nueva instancia de la clase IPictureDisp
+    ''' Crear una nueva instancia de la clase PictureDispConverter
     ''' </summary>
     Sub New()
         MyBase.New("59EE46BA-677D-4d20-BF10-8D8067CB8B32")
