@@ -91,16 +91,20 @@ Friend Class AddIn
         Assert.True(condition())
     End Sub
 
-    ' Signs in through the configuration window, as the user does.
-    Public Shared Sub SignIn(ByVal user As String, ByVal password As String)
+    ' Fills the configuration window and presses Save, as the user does.
+    Public Shared Sub Save(ByVal server As String, ByVal workspace As String, ByVal user As String, ByVal password As String)
         Run(Sub()
                 ShowConfigurationForm()
-                configurationWindow.TextBoxServer.Text = "localhost:" & Port
-                configurationWindow.TextBoxEnvironment.Text = "workflow"
+                configurationWindow.TextBoxServer.Text = server
+                configurationWindow.TextBoxEnvironment.Text = workspace
                 configurationWindow.TextBoxUsername.Text = user
                 configurationWindow.TextBoxPassword.Text = password
                 configurationWindow.ButtonSave.PerformClick()
             End Sub)
+    End Sub
+
+    Public Shared Sub SignIn(ByVal user As String, ByVal password As String)
+        Save("localhost:" & Port, "workflow", user, password)
     End Sub
 
     ' Lets the configuration window's timer tick until the condition holds.

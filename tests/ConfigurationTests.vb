@@ -5,23 +5,12 @@ Public Class ConfigurationTests
         AddIn.TakeMessages()
     End Sub
 
-    Private Shared Sub Save(ByVal server As String, ByVal workspace As String, ByVal user As String, ByVal password As String)
-        AddIn.Run(Sub()
-                      ShowConfigurationForm()
-                      configurationWindow.TextBoxServer.Text = server
-                      configurationWindow.TextBoxEnvironment.Text = workspace
-                      configurationWindow.TextBoxUsername.Text = user
-                      configurationWindow.TextBoxPassword.Text = password
-                      configurationWindow.ButtonSave.PerformClick()
-                  End Sub)
-    End Sub
-
     <Fact>
     Public Sub SaveAsksForEachRequiredField()
         Dim address As String = "localhost:" & AddIn.Port
-        Save("", "workflow", "jane", "secret")
-        Save(address, "", "jane", "secret")
-        Save(address, "workflow", "", "secret")
+        AddIn.Save("", "workflow", "jane", "secret")
+        AddIn.Save(address, "", "jane", "secret")
+        AddIn.Save(address, "workflow", "", "secret")
         Assert.Equal({"inOutlook: The ""Server"" is required.", "inOutlook: The ""Workspace"" is required.", "inOutlook: The ""Username"" is required."}, AddIn.TakeMessages())
         Assert.True(configurationWindow.Visible)
     End Sub
@@ -30,7 +19,7 @@ Public Class ConfigurationTests
     Public Sub SaveWithAWrongPasswordShowsTheServersMessageAndChangesNothing()
         AddIn.SignIn("jane", "secret")
         Dim url As String = AddIn.Folder("B. Inbox").WebViewURL
-        Save("localhost:" & AddIn.Port, "workflow", "admin", "wrong")
+        AddIn.Save("localhost:" & AddIn.Port, "workflow", "admin", "wrong")
         Assert.Equal({"An error ocurred: Wrong password."}, AddIn.TakeMessages())
         Assert.Equal("jane", username)
         Assert.Equal("jane", Global.inOutlook.My.MySettings.Default.username)
@@ -41,7 +30,7 @@ Public Class ConfigurationTests
     <Fact>
     Public Sub SaveSignsInStoresTheSettingsAndSetsTheWebViews()
         AddIn.SignIn("jane", "secret")
-        Save("localhost:" & AddIn.Port, "workflow", "admin", "admin")
+        AddIn.Save("localhost:" & AddIn.Port, "workflow", "admin", "admin")
         Assert.Empty(AddIn.TakeMessages())
         Assert.Equal("4a1b2c3d4e5f60718293a4b5c6d7e8f9", userUID)
         Assert.Equal("admin", Global.inOutlook.My.MySettings.Default.username)

@@ -102,9 +102,11 @@ Public Class MainWindow
             Next
         Next
         For Each bar As CommandBar In host.Application.ActiveExplorer().CommandBars
-            For Each control As CommandBarButton In bar.Controls
-                If bar.Visible Then AddButton(control.Caption, AddressOf control.Execute)
-            Next
+            If bar.Visible Then
+                For Each control As CommandBarButton In bar.Controls
+                    AddButton(control.Caption, AddressOf control.Execute)
+                Next
+            End If
         Next
         ShowFolders()
         tree.ExpandAll()
