@@ -27,6 +27,7 @@ Public Class ThisAddIn
         bar.Visible = True
 
         configurationWindow = New frmConfiguration()
+        Dim handle As IntPtr = configurationWindow.Handle ' the counter's thread hands ShowConfigurationForm to it
         If server <> "" Then
             userUID = Valtafen.Authenticate(protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=authenticate", username, password)
         End If

@@ -26,10 +26,14 @@ Public Class CounterTests
 
     <Fact>
     Public Sub AnUnreachableServerOpensTheConfigurationAndTheCounterResumesAfterIt()
-        AddIn.Run(Sub()
-                      configurationWindow.Hide()
-                      server = "localhost:1"
-                  End Sub)
+        AppDomain.CreateDomain("start", Nothing, AppDomain.CurrentDomain.SetupInformation).DoCallBack(AddressOf LoseTheServerAfterAStart)
+    End Sub
+
+    ' In a domain of its own, after a start with the saved settings: the configuration window has never been shown.
+    Private Shared Sub LoseTheServerAfterAStart()
+        AddIn.Start()
+        Assert.False(configurationWindow.Visible)
+        AddIn.Run(Sub() server = "localhost:1")
         AddIn.TickUntil(Function() configurationWindow.Visible)
         AddIn.Run(Sub()
                       server = "localhost:" & AddIn.Port
