@@ -220,6 +220,7 @@ Module General
                 End If
             End If
         Catch ex As System.Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "An error ocurred")
         End Try
     End Sub
 
@@ -397,7 +398,7 @@ Module General
                         End If
                     End If
                 Else
-                    configurationWindow.Enabled = False
+                    configurationWindow.TimerControl.Enabled = False
                     xmlNodes = myXmlDocument.SelectNodes("//description")
                     If xmlNodes.Count > 0 Then
                         MsgBox(xmlNodes(0).InnerText, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "An error ocurred")
@@ -411,6 +412,7 @@ Module General
             inExecution = False
             configurationWindow.Invoke(New MethodInvoker(AddressOf ShowConfigurationForm))
         Catch e As System.Exception
+            inExecution = False
         End Try
     End Sub
 
@@ -454,9 +456,9 @@ Module General
                 Try
                     objSubMapiFolder = objMapiFolder.Folders(prefix(0))
 
-                    For Each objMailItem In objSubMapiFolder.Items
+                    For Each objMailItem In objSubMapiFolder.Items.Cast(Of Object)().ToList()
                         Try
-                            postData = System.Text.Encoding.ASCII.GetBytes("method=autopilot&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&task=" & prefix(1) & "&from=" & objMailItem.SenderEmailAddress & "&to=" & objMailItem.To & "&cc=" & objMailItem.CC & "&bcc=" & objMailItem.BCC & "&subject=" & objMailItem.Subject & "&body=" & objMailItem.Body)
+                            postData = System.Text.Encoding.ASCII.GetBytes("method=autopilot&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&task=" & prefix(1) & "&from=" & WebUtility.UrlEncode(objMailItem.SenderEmailAddress) & "&to=" & WebUtility.UrlEncode(objMailItem.To) & "&cc=" & WebUtility.UrlEncode(objMailItem.CC) & "&bcc=" & WebUtility.UrlEncode(objMailItem.BCC) & "&subject=" & WebUtility.UrlEncode(objMailItem.Subject) & "&body=" & WebUtility.UrlEncode(objMailItem.Body))
                             responseData = Client.UploadData(protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest", "POST", postData)
                             myXmlDocument.LoadXml(New String(System.Text.Encoding.ASCII.GetChars(responseData)))
                             xmlNodes = myXmlDocument.SelectNodes("//status")

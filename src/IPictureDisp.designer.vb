@@ -23,6 +23,7 @@ Public Class PictureDispConverter
         Dim g As Graphics = Graphics.FromImage(aBmp)
         g.FillRectangle(Brushes.White, 0, 0, 16, 16)
         g.DrawImage(pImg, 0, 0, 16, 16)
+        g.Dispose()
         Return CType(AxHost.GetIPictureFromPicture(aBmp), stdole.IPictureDisp)
     End Function
     ''' <summary>
@@ -38,6 +39,7 @@ Public Class PictureDispConverter
         Dim aBmp As New Bitmap(16, 16)
         Dim g As Graphics = Graphics.FromImage(aBmp)
         g.DrawImage(pImg, 0, 0, 16, 16)
+        g.Dispose()
         For x As Integer = 0 To 15
             For y As Integer = 0 To 15
                 Dim aPixel As Integer = aBmp.GetPixel(x, y).A

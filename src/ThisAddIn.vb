@@ -1,4 +1,5 @@
 Imports Microsoft.Office.Core
+Imports System.Security.Cryptography
 
 Public Class ThisAddIn
 
@@ -10,7 +11,11 @@ Public Class ThisAddIn
         server = My.Settings.server
         environment = My.Settings.environment
         username = My.Settings.username
-        password = My.Settings.password
+        Try
+            password = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(My.Settings.password), Nothing, DataProtectionScope.CurrentUser))
+        Catch ex As System.Exception
+            password = My.Settings.password ' saved in clear text before it was protected
+        End Try
         language = My.Settings.language
         skin = My.Settings.skin
         enableCasesMenu = My.Settings.enableCasesMenu

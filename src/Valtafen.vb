@@ -58,7 +58,7 @@ Module Valtafen
                     Crypted = Crypted & Hex(Char1)
                 End If
             Next
-            If Len(Hex(SizeText)) < 2 Then
+            If Len(Hex(SizeText * 2)) < 2 Then
                 Crypted = Crypted & "0" & Hex(SizeText * 2)
             Else
                 Crypted = Crypted & Hex(SizeText * 2)
@@ -253,6 +253,7 @@ Hell:
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Exclamation, "An error ocurred")
         End Try
+        myWebClient.Dispose()
 
         Return Result
     End Function

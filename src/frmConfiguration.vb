@@ -1,4 +1,5 @@
 Imports System.Threading
+Imports System.Security.Cryptography
 
 Public Class frmConfiguration
     Public mThreadFic As Thread
@@ -104,7 +105,7 @@ Public Class frmConfiguration
             My.Settings.server = General.server
             My.Settings.environment = General.environment
             My.Settings.username = General.username
-            My.Settings.password = General.password
+            My.Settings.password = Convert.ToBase64String(ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(General.password), Nothing, DataProtectionScope.CurrentUser))
             My.Settings.language = General.language
             My.Settings.skin = General.skin
             My.Settings.enableCasesMenu = General.enableCasesMenu

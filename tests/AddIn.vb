@@ -16,10 +16,7 @@ Friend Class AddIn
     ' Each test class calls it first; the first call starts all.
     Public Shared Sub Start()
         If Host IsNot Nothing Then Exit Sub
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        probe.Start()
-        Port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
-        probe.Stop()
+        Port = FreePort()
         Call New WorkflowServer.Server("workflow", "data.xml").Start(Port)
 
         Dim ready As New ManualResetEvent(False)
@@ -41,6 +38,34 @@ Friend Class AddIn
                 Host.Start()
             End Sub)
     End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        FreePort = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+    End Function
+
+    ' The address of a web server that is not the workflow server: it answers each request with the reply.
+    Public Shared Function ServerAnswering(ByVal reply As String) As String
+        Dim listener As New Net.HttpListener()
+        Dim address As String = "localhost:" & FreePort()
+        listener.Prefixes.Add("http://" & address & "/")
+        listener.Start()
+        Dim answering As New Thread(Sub()
+                                        Do
+                                            Dim response As Net.HttpListenerResponse = listener.GetContext().Response
+                                            Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes(reply)
+                                            response.OutputStream.Write(bytes, 0, bytes.Length)
+                                            response.Close()
+                                            Interlocked.Increment(Answers)
+                                        Loop
+                                    End Sub) With {.IsBackground = True}
+        answering.Start()
+        Return address
+    End Function
+
+    Public Shared Answers As Integer
 
     Public Shared Sub SaveSettings(ByVal port As Integer, ByVal user As String, ByVal password As String)
         General.initSettings()

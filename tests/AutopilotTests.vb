@@ -52,7 +52,7 @@ Public Class AutopilotTests
         Dim orders As Mail.MAPIFolder = Nothing
         AddIn.Run(Sub()
                       orders = AddIn.Folder("Autopilot").Folders.Add("Orders")
-                      For Each subject As String In {"First order", "Second order"}
+                      For Each subject As String In {"First order", "Order for Müller & Sons", "Third order"}
                           Dim mail As Mail._MailItem = orders.Items.Add()
                           mail.SenderEmailAddress = "bob@example.com"
                           mail.Subject = subject
@@ -60,13 +60,14 @@ Public Class AutopilotTests
                       Next
                       autopilotData("Orders") = "Orders|11112222333344445555666677778888"
                   End Sub)
-        AddIn.TickUntil(Function() AddIn.Folder("B. Inbox").Name = "B. Inbox (4)")
+        AddIn.Run(AddressOf AutoPilot) ' a tick's run
         Assert.Equal(0, orders.Items.Count)
+        AddIn.TickUntil(Function() AddIn.Folder("B. Inbox").Name = "B. Inbox (5)")
         Dim processed As Mail.MAPIFolder = AddIn.Folder("Autopilot").Folders("Processed Emails")
-        Assert.Equal({"First order", "Second order"}, processed.Items.Cast(Of Mail._MailItem)().Where(Function(m) Not m.UnRead).Select(Function(m) m.Subject))
+        Assert.Equal({"First order", "Order for Müller & Sons", "Third order"}, processed.Items.Cast(Of Mail._MailItem)().Where(Function(m) Not m.UnRead).Select(Function(m) m.Subject))
         Dim todo As String = New Net.WebClient().DownloadString(AddIn.Folder("B. Inbox").WebViewURL)
         Assert.Contains("First order (bob@example.com)", todo)
-        Assert.Contains("Second order (bob@example.com)", todo)
+        Assert.Contains("Order for Müller &amp; Sons (bob@example.com)", todo)
         Assert.Empty(AddIn.TakeMessages())
     End Sub
 End Class

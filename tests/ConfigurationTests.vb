@@ -34,7 +34,7 @@ Public Class ConfigurationTests
         Assert.Empty(AddIn.TakeMessages())
         Assert.Equal("4a1b2c3d4e5f60718293a4b5c6d7e8f9", userUID)
         Assert.Equal("admin", Global.inOutlook.My.MySettings.Default.username)
-        Assert.Equal("admin", Global.inOutlook.My.MySettings.Default.password)
+        Assert.NotEqual("admin", Global.inOutlook.My.MySettings.Default.password)
         Assert.Equal("localhost:" & AddIn.Port, Global.inOutlook.My.MySettings.Default.server)
         Dim rest As String = "http://localhost:" & AddIn.Port & "/sysworkflow/en/neoclassic/N_InOutlook/services/rest?method="
         Dim user As String = "&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key)

@@ -25,6 +25,29 @@ Public Class CounterTests
     End Sub
 
     <Fact>
+    Public Sub AReplyWithoutStatusStopsTheCounterAndOneThatIsNoXmlDoesNotStopItForGood()
+        Try
+            AddIn.Run(Sub() server = AddIn.ServerAnswering("<html><body>Welcome</body></html>"))
+            AddIn.TickUntil(Function() AddIn.Messages.Count > 0)
+            Assert.Equal({"An error ocurred: Unknow error."}, AddIn.TakeMessages())
+            AddIn.WaitFor(Function() Not configurationWindow.TimerControl.Enabled)
+            Assert.True(configurationWindow.Enabled)
+
+            Dim answers As Integer = AddIn.Answers
+            AddIn.Run(Sub() server = AddIn.ServerAnswering("Service unavailable"))
+            AddIn.TickUntil(Function() AddIn.Answers > answers)
+            AddIn.Run(Sub()
+                          server = "localhost:" & AddIn.Port
+                          AddIn.Folder("B. Inbox").Name = "B. Inbox"
+                      End Sub)
+            AddIn.TickUntil(Function() AddIn.Folder("B. Inbox").Name = "B. Inbox (1)")
+            Assert.Empty(AddIn.TakeMessages())
+        Finally
+            AddIn.SignIn("jane", "secret")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnUnreachableServerOpensTheConfigurationAndTheCounterResumesAfterIt()
         AppDomain.CreateDomain("start", Nothing, AppDomain.CurrentDomain.SetupInformation).DoCallBack(AddressOf LoseTheServerAfterAStart)
     End Sub

@@ -6,17 +6,18 @@ Public Class StartTests
         AddIn.Start()
     End Sub
 
-    ' A start in a fresh application domain, with fresh settings and add-in; what it shows comes back as text.
+    ' A start in a fresh application domain and add-in, with no settings or with those that the last one's
+    ' configuration window saved; what it shows comes back as text. Then the user signs in as jane there.
     Private Shared Function StartAnew(ByVal saved As Boolean) As String
         Dim domain As AppDomain = AppDomain.CreateDomain("start", Nothing, AppDomain.CurrentDomain.SetupInformation)
-        domain.SetData("port", If(saved, AddIn.Port, 0))
+        domain.SetData("saved", saved)
+        domain.SetData("port", AddIn.Port)
         domain.DoCallBack(AddressOf Start)
         Return CStr(domain.GetData("shown"))
     End Function
 
     Private Shared Sub Start()
-        Dim port As Integer = CInt(AppDomain.CurrentDomain.GetData("port"))
-        If port = 0 Then General.initSettings() Else AddIn.SaveSettings(port, "jane", "secret")
+        If Not CBool(AppDomain.CurrentDomain.GetData("saved")) Then General.initSettings()
         Dim host As New OutlookStandIn.OutlookHost("")
         host.Start()
         Dim root As Microsoft.Office.Interop.Outlook.MAPIFolder = GetFolder(host.Inbox, "(*)")
@@ -31,6 +32,11 @@ Public Class StartTests
         Next
         shown.Add("window " & configurationWindow.Visible & ", timer " & configurationWindow.TimerControl.Enabled & ", user " & userUID)
         AppDomain.CurrentDomain.SetData("shown", String.Join(vbLf, shown))
+        configurationWindow.TextBoxServer.Text = "localhost:" & CInt(AppDomain.CurrentDomain.GetData("port"))
+        configurationWindow.TextBoxEnvironment.Text = "workflow"
+        configurationWindow.TextBoxUsername.Text = "jane"
+        configurationWindow.TextBoxPassword.Text = "secret"
+        configurationWindow.ButtonSave.PerformClick()
     End Sub
 
     <Fact>
@@ -41,6 +47,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub StartWithSavedSettingsSignsInAndSetsTheWebViews()
+        StartAnew(False)
         Dim shown As String = StartAnew(True)
         Assert.Contains("B. Inbox=http://localhost:" & AddIn.Port & "/sysworkflow/en/neoclassic/N_InOutlook/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt("9f8e7d6c5b4a39281706f5e4d3c2b1a0", Valtafen.Key) & "&type=todo&ecm=0", shown)
         Assert.EndsWith("window False, timer True, user 9f8e7d6c5b4a39281706f5e4d3c2b1a0", shown)

@@ -6,7 +6,7 @@ Namespace Microsoft.Office.Core
         msoControlButton = 1
     End Enum
 
-    ' A stand-in collection: For Each runs over a copy, so that an item may be moved while it runs.
+    ' A stand-in collection: For Each runs over a copy of it (a folder's Items walk themselves, as in Outlook).
     Public Class SnapshotCollection(Of T)
         Implements IEnumerable
 
@@ -18,7 +18,7 @@ Namespace Microsoft.Office.Core
             End Get
         End Property
 
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Public Overridable Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return list.ToArray().GetEnumerator()
         End Function
     End Class

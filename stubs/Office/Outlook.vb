@@ -102,6 +102,19 @@ Namespace Microsoft.Office.Interop.Outlook
             list.Add(mail)
             Return mail
         End Function
+
+        ' As in Outlook, the items are walked by index: one moved out while they are walked moves the next into its place.
+        Public Overrides Function GetEnumerator() As IEnumerator
+            Return Walk()
+        End Function
+
+        Private Iterator Function Walk() As IEnumerator
+            Dim index As Integer = 0
+            Do While index < list.Count
+                Yield list(index)
+                index += 1
+            Loop
+        End Function
     End Class
 
     Public Class _MailItem

@@ -49,7 +49,7 @@ Public Class Server
         Loop
     End Sub
 
-    ' The query's fields and, for a POST, the form's, taken as the add-in sends them.
+    ' The query's fields and, for a POST, the form's, URL-decoded.
     Private Shared Function ReadFields(ByVal request As HttpListenerRequest) As Dictionary(Of String, String)
         Dim fields As New Dictionary(Of String, String)
         For Each name As String In request.QueryString.AllKeys
@@ -59,7 +59,7 @@ Public Class Server
             Using reader As New IO.StreamReader(request.InputStream)
                 For Each pair As String In reader.ReadToEnd().Split("&"c)
                     Dim parts As String() = pair.Split(New Char() {"="c}, 2)
-                    fields(parts(0)) = If(parts.Length > 1, parts(1), "")
+                    fields(parts(0)) = If(parts.Length > 1, WebUtility.UrlDecode(parts(1)), "")
                 Next
             End Using
         End If
