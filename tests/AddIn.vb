@@ -116,16 +116,21 @@ Friend Class AddIn
         Assert.True(condition())
     End Sub
 
-    ' Fills the configuration window and presses Save, as the user does.
+    ' Opens the configuration window, fills it and presses Save, as the user does.
     Public Shared Sub Save(ByVal server As String, ByVal workspace As String, ByVal user As String, ByVal password As String)
         Run(Sub()
                 ShowConfigurationForm()
-                configurationWindow.TextBoxServer.Text = server
-                configurationWindow.TextBoxEnvironment.Text = workspace
-                configurationWindow.TextBoxUsername.Text = user
-                configurationWindow.TextBoxPassword.Text = password
-                configurationWindow.ButtonSave.PerformClick()
+                Fill(server, workspace, user, password)
             End Sub)
+    End Sub
+
+    ' Fills the configuration window that stands open and presses Save.
+    Public Shared Sub Fill(ByVal server As String, ByVal workspace As String, ByVal user As String, ByVal password As String)
+        configurationWindow.TextBoxServer.Text = server
+        configurationWindow.TextBoxEnvironment.Text = workspace
+        configurationWindow.TextBoxUsername.Text = user
+        configurationWindow.TextBoxPassword.Text = password
+        configurationWindow.ButtonSave.PerformClick()
     End Sub
 
     Public Shared Sub SignIn(ByVal user As String, ByVal password As String)

@@ -32,11 +32,7 @@ Public Class StartTests
         Next
         shown.Add("window " & configurationWindow.Visible & ", timer " & configurationWindow.TimerControl.Enabled & ", user " & userUID)
         AppDomain.CurrentDomain.SetData("shown", String.Join(vbLf, shown))
-        configurationWindow.TextBoxServer.Text = "localhost:" & CInt(AppDomain.CurrentDomain.GetData("port"))
-        configurationWindow.TextBoxEnvironment.Text = "workflow"
-        configurationWindow.TextBoxUsername.Text = "jane"
-        configurationWindow.TextBoxPassword.Text = "secret"
-        configurationWindow.ButtonSave.PerformClick()
+        AddIn.Fill("localhost:" & CInt(AppDomain.CurrentDomain.GetData("port")), "workflow", "jane", "secret")
     End Sub
 
     <Fact>

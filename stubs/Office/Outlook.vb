@@ -104,11 +104,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
 
         ' As in Outlook, the items are walked by index: one moved out while they are walked moves the next into its place.
-        Public Overrides Function GetEnumerator() As IEnumerator
-            Return Walk()
-        End Function
-
-        Private Iterator Function Walk() As IEnumerator
+        Public Overrides Iterator Function GetEnumerator() As IEnumerator
             Dim index As Integer = 0
             Do While index < list.Count
                 Yield list(index)
