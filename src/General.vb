@@ -122,7 +122,7 @@ Module General
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls
             ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(AddressOf AcceptAllCertifications)
 
-            myXmlDocument.LoadXml(Client.DownloadString(protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=getInitialTasks&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER")))
+            myXmlDocument.LoadXml(Client.DownloadString(protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=getInitialTasks&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key)))
 
             xmlNodes = myXmlDocument.SelectNodes("//response//status")
             If xmlNodes.Count > 0 Then
@@ -317,20 +317,20 @@ Module General
 
         OutlookFolders = applicationObject.GetNamespace("MAPI").GetDefaultFolder(OlDefaultFolders.olFolderInbox)
 
-        CreateFolder(OutlookFolders, "(*) ProcessMaker", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&type=todo&ecm=" & enableCasesMenu)
+        CreateFolder(OutlookFolders, "(*) ProcessMaker", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key) & "&type=todo&ecm=" & enableCasesMenu)
         IncomingFolder = OutlookFolders.Folders.Item("(*) ProcessMaker")
 
-        CreateFolder(IncomingFolder, "A. New Case", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openStartCase&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&type=startCase&ecm=" & enableCasesMenu)
+        CreateFolder(IncomingFolder, "A. New Case", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openStartCase&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key) & "&type=startCase&ecm=" & enableCasesMenu)
 
-        CreateFolder(IncomingFolder, "B. Inbox", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&type=todo&ecm=" & enableCasesMenu)
+        CreateFolder(IncomingFolder, "B. Inbox", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key) & "&type=todo&ecm=" & enableCasesMenu)
 
-        CreateFolder(IncomingFolder, "C. Draft", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&type=draft&ecm=" & enableCasesMenu)
+        CreateFolder(IncomingFolder, "C. Draft", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key) & "&type=draft&ecm=" & enableCasesMenu)
 
-        CreateFolder(IncomingFolder, "D. Participated", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&type=sent&ecm=" & enableCasesMenu)
+        CreateFolder(IncomingFolder, "D. Participated", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key) & "&type=sent&ecm=" & enableCasesMenu)
 
-        CreateFolder(IncomingFolder, "E. Unassigned", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&type=selfservice&ecm=" & enableCasesMenu)
+        CreateFolder(IncomingFolder, "E. Unassigned", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key) & "&type=selfservice&ecm=" & enableCasesMenu)
 
-        CreateFolder(IncomingFolder, "F. Paused", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&type=paused&ecm=" & enableCasesMenu)
+        CreateFolder(IncomingFolder, "F. Paused", protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=openCasesList&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key) & "&type=paused&ecm=" & enableCasesMenu)
 
         OutlookFolders = Nothing
         IncomingFolder = Nothing
@@ -372,7 +372,7 @@ Module General
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls
                 ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(AddressOf AcceptAllCertifications)
 
-                myXmlDocument.LoadXml(Client.DownloadString(protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=getNewCases&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER")))
+                myXmlDocument.LoadXml(Client.DownloadString(protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=getNewCases&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key)))
                 xmlNodes = myXmlDocument.SelectNodes("//status")
                 If xmlNodes.Count > 0 Then
                     If xmlNodes(0).InnerText = "OK" Then
@@ -458,7 +458,7 @@ Module General
 
                     For Each objMailItem In objSubMapiFolder.Items.Cast(Of Object)().ToList()
                         Try
-                            postData = System.Text.Encoding.ASCII.GetBytes("method=autopilot&userUID=" & Valtafen.Encrypt(userUID, "ENCRYPTION_KEY_PLACEHOLDER") & "&task=" & prefix(1) & "&from=" & WebUtility.UrlEncode(objMailItem.SenderEmailAddress) & "&to=" & WebUtility.UrlEncode(objMailItem.To) & "&cc=" & WebUtility.UrlEncode(objMailItem.CC) & "&bcc=" & WebUtility.UrlEncode(objMailItem.BCC) & "&subject=" & WebUtility.UrlEncode(objMailItem.Subject) & "&body=" & WebUtility.UrlEncode(objMailItem.Body))
+                            postData = System.Text.Encoding.ASCII.GetBytes("method=autopilot&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key) & "&task=" & prefix(1) & "&from=" & WebUtility.UrlEncode(objMailItem.SenderEmailAddress) & "&to=" & WebUtility.UrlEncode(objMailItem.To) & "&cc=" & WebUtility.UrlEncode(objMailItem.CC) & "&bcc=" & WebUtility.UrlEncode(objMailItem.BCC) & "&subject=" & WebUtility.UrlEncode(objMailItem.Subject) & "&body=" & WebUtility.UrlEncode(objMailItem.Body))
                             responseData = Client.UploadData(protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest", "POST", postData)
                             myXmlDocument.LoadXml(New String(System.Text.Encoding.ASCII.GetChars(responseData)))
                             xmlNodes = myXmlDocument.SelectNodes("//status")
