@@ -100,7 +100,7 @@ Module General
         End Try
     End Sub
 
-    Function AcceptAllCertifications(ByVal sender As Object, ByVal certification As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As SslPolicyErrors) As Boolean
+    Function ValidateServerCertificate(ByVal sender As Object, ByVal certification As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As SslPolicyErrors) As Boolean
         Return sslPolicyErrors = SslPolicyErrors.None
     End Function
 
@@ -120,7 +120,7 @@ Module General
         Try
             ServicePointManager.Expect100Continue = True
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls
-            ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(AddressOf AcceptAllCertifications)
+            ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(AddressOf ValidateServerCertificate)
 
             myXmlDocument.LoadXml(Client.DownloadString(protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=getInitialTasks&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key)))
 
@@ -370,7 +370,7 @@ Module General
 
                 ServicePointManager.Expect100Continue = True
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(AddressOf AcceptAllCertifications)
+                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(AddressOf ValidateServerCertificate)
 
                 myXmlDocument.LoadXml(Client.DownloadString(protocol & "://" & server & "/sys" & environment & "/" & language & "/" & skin & "/" & plugin & "/services/rest?method=getNewCases&userUID=" & Valtafen.Encrypt(userUID, Valtafen.Key)))
                 xmlNodes = myXmlDocument.SelectNodes("//status")

@@ -230,7 +230,7 @@ Hell:
                                                    SecurityProtocolType.Tls11 Or
                                                    SecurityProtocolType.Tls12
             ' Validate the server certificate before sending the credentials.
-            ServicePointManager.ServerCertificateValidationCallback = AddressOf Valtafen.AcceptAllCertifications
+            ServicePointManager.ServerCertificateValidationCallback = AddressOf Valtafen.ValidateServerCertificate
             response.LoadXml(myWebClient.DownloadString(URL & "&username=" & Encrypt(Username, Key) & "&password=" & Encrypt(Password, Key)))
             nodes = response.SelectNodes("//status")
             If (nodes.Count > 0) Then
@@ -259,7 +259,7 @@ Hell:
     End Function
 
     ' Certificate validation callback: the server certificate is accepted only when no SSL policy errors were found.
-    Public Function AcceptAllCertifications(ByVal sender As Object, ByVal certification As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
+    Public Function ValidateServerCertificate(ByVal sender As Object, ByVal certification As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
         Return sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
     End Function
 
