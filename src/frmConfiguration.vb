@@ -2,7 +2,7 @@ Imports System.Threading
 Imports System.Security.Cryptography
 
 Public Class frmConfiguration
-    Public mThreadFic As Thread
+    Public casesNumbersThread As Thread
 
     Private Sub frmConfiguration_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         e.Cancel = True
@@ -130,8 +130,8 @@ Public Class frmConfiguration
         Try
             General.AuthWithStamp(General.protocol & "://" & General.server & "/sys" & General.environment & "/" & General.language & "/" & General.skin & "/" & General.plugin & "/services/rest?method=authenticate", General.username, General.password)
             General.AutoPilot()
-            mThreadFic = New Thread(AddressOf General.GetCasesNumbers)
-            mThreadFic.Start()
+            casesNumbersThread = New Thread(AddressOf General.GetCasesNumbers)
+            casesNumbersThread.Start()
         Catch ex As Exception
 
         End Try
