@@ -92,7 +92,7 @@ End Class
 Partial Class ThisRibbonCollection
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute()> _
-    Friend ReadOnly Property Ribbon1() As mainRibbon
+    Friend ReadOnly Property mainRibbon() As mainRibbon
         Get
             Return Me.GetRibbon(Of mainRibbon)()
         End Get

@@ -2,11 +2,11 @@ Imports Microsoft.Office.Tools.Ribbon
 
 Public Class mainRibbon
 
-    Private Sub Ribbon1_Load(sender As Object, e As RibbonUIEventArgs) Handles MyBase.Load
+    Private Sub mainRibbon_Load(sender As Object, e As RibbonUIEventArgs) Handles MyBase.Load
 
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As RibbonControlEventArgs) Handles buttonConfiguration.Click
+    Private Sub buttonConfiguration_Click(sender As Object, e As RibbonControlEventArgs) Handles buttonConfiguration.Click
         ShowConfigurationForm()
     End Sub
 End Class
