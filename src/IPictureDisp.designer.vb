@@ -10,7 +10,7 @@ Public Class PictureDispConverter
         MyBase.New("59EE46BA-677D-4d20-BF10-8D8067CB8B32")
     End Sub
     ''' <summary>
-    ''' Escala la proporcionar imagen, adecuadamente para showing como un icono
+    ''' Escala la imagen proporcionada, adecuadamente para mostrarla como un icono
     ''' </summary>
     ''' <param name="pImg">
     ''' Imagen de ser transformado.
@@ -27,7 +27,7 @@ Public Class PictureDispConverter
         Return CType(AxHost.GetIPictureFromPicture(aBmp), stdole.IPictureDisp)
     End Function
     ''' <summary>
-    ''' Obtiene el canal alfa de la imagen proporcionada y crea una nueva máscara para ser utilizado como button.
+    ''' Obtiene el canal alfa de la imagen proporcionada y crea una nueva máscara para ser utilizada como botón.
     ''' </summary>
     ''' <param name="pImg">
     ''' Imagen de ser transformado.
